@@ -2,7 +2,7 @@ Imports System.IO
 Imports System.Reflection
 Imports System.Runtime.InteropServices
 Imports System.Windows
-Imports AlveRio.SolletixLicensingNamespace
+Imports AlveRio.NewHelper
 
 Namespace NewHelper
  ''' <summary>
@@ -488,7 +488,7 @@ Namespace NewHelper
   ''' Returns False when the component, either type or the method is unavailable, when the call
   ''' returns False, or on an exception.
   ''' </summary>
-  Public Function GetOptions(ByVal pt As AlveRio.SolletixLicensingNamespace.Product, ByVal ot As AlveRio.SolletixLicensingNamespace.OptionType, ByRef lo As List(Of LicenseOptionHelper)) As Boolean
+  Public Function GetOptions(ByVal pt As AlveRio.NewHelper.Product, ByVal ot As AlveRio.NewHelper.OptionType, ByRef lo As List(Of LicenseOptionHelper)) As Boolean
 
     Try
 
@@ -548,7 +548,7 @@ Namespace NewHelper
   ''' Returns Nothing when the component is unavailable. A missing GetOptionTypeName method makes
   ''' Invoke throw. That exception is shown in a message box, and the function also returns Nothing.
   ''' </summary>
-  Public Function GetOptionTypeName(ByVal ot As AlveRio.SolletixLicensingNamespace.OptionType) As String
+  Public Function GetOptionTypeName(ByVal ot As AlveRio.NewHelper.OptionType) As String
 
     Dim GetOptionsInvokeResult As String
 
