@@ -26,6 +26,7 @@ Public Class SolletixLicense
         If product = PCDMIS AndAlso KnownOptions.ContainsKey(optionType) Then
             options.Add(New LicenseOption(KnownOptions(optionType), GetOptionTypeName(optionType)))
         End If
+        Trace.WriteLine("SolletixLicense.GetOptions " & product & ", " & optionType & ": " & options.Count & " option(s), none licensed")
         Return True
     End Function
 
@@ -35,6 +36,7 @@ Public Class SolletixLicense
     End Function
 
     Public Shared Function ModuleIsLicensed(moduleId As Integer, subModule As Integer) As Boolean
+        Trace.WriteLine("SolletixLicense.ModuleIsLicensed " & moduleId & ", " & subModule & ": refused")
         Return False
     End Function
 
