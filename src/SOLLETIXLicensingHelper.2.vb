@@ -253,10 +253,9 @@ Public Class SolletixLicensingHelperDongle
             ' Only a found type is cached. A Nothing result is looked up again on the next
             ' call.
             If _solletixLicensingType Is Nothing Then
-                If LoadAssembly() = False Then Return Nothing
-                ' _solletixLicensingAss is Nothing here when the DLL file was absent, because
-                ' LoadAssembly still returns True. The resulting exception is caught below and
-                ' shown as a warning.
+                If LoadAssembly() = False OrElse _solletixLicensingAss Is Nothing Then Return Nothing
+                ' _solletixLicensingAss is Nothing when the DLL file was absent, because
+                ' LoadAssembly still returns True. The line above then returns Nothing.
                 _solletixLicensingType = _solletixLicensingAss.GetType("SolletixLicensing.SolletixLicense")
             End If
             tType = _solletixLicensingType

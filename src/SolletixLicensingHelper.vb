@@ -381,7 +381,7 @@ Public Class SolletixLicensingHelper
             ' replaced, resolves it again.
             If _solletixLicensingType Is Nothing Then
                 Dim LoadAssembly As Boolean = Me.LoadAssembly()
-                If LoadAssembly = False Then
+                If LoadAssembly = False OrElse _solletixLicensingAss Is Nothing Then
                     Trace.WriteLine("GetSolletixLicensingType = LoadAssembly Is Nothing")
                     Return Nothing
                 End If

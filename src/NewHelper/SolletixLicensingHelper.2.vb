@@ -265,7 +265,7 @@ Namespace NewHelper
 
             Try
                 If _solletixLicensingType Is Nothing Then
-                    If LoadAssembly() = False Then
+                    If LoadAssembly() = False OrElse _solletixLicensingAss Is Nothing Then
                         oRet = Nothing
 
                         Return oRet

@@ -324,7 +324,7 @@ Namespace NewHelper
 
       If (Me._solletixLicensingType Is Nothing) Then
 
-        If Not LoadAssembly() Then
+        If Not LoadAssembly() OrElse _solletixLicensingAss Is Nothing Then
 
           Return Nothing
         End If

@@ -27,6 +27,19 @@ Public Class LicenseChecksTests
     End Sub
 
     <Fact>
+    Public Sub WithoutTheLibrary_ChecksAnswerFalse_AndShowNoError()
+        Dim library As String = IO.Path.Combine(IO.Path.GetDirectoryName(GetType(SolletixLicensingHelper).Assembly.Location), "SolletixLicensing.dll")
+        IO.File.Move(library, library & ".absent")
+        Try
+            Assert.False(SolletixLicensingHelper.IsLizensePresentOnDongle("MTA Converter"))
+            Assert.False(NewHelper.SolletixLicensingHelper.IsMTAConverterLizensePresent())
+        Finally
+            IO.File.Move(library & ".absent", library)
+        End Try
+        ' Dispose checks that no message box was shown.
+    End Sub
+
+    <Fact>
     Public Sub BMWConverter_IsListedAmongDCTOptions_ButNotLicensed()
         Assert.False(SolletixLicensingHelper.IsBMWConverterLizensePresent())
 
