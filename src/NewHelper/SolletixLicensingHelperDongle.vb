@@ -1,8 +1,6 @@
 Option Explicit On
 Option Strict On
 Imports System.Windows
-Imports AlveRio.SolletixLicensing
-Imports SolletixLicensing
 
 Namespace NewHelper
 
