@@ -344,8 +344,7 @@ Public Class SolletixLicensingHelper
             _solletixLicensingOptionType = Nothing
             If _solletixLicensingOptionType Is Nothing Then
                 Trace.WriteLine("GetSolletixLicensingoptionType() _solletixLicensingOptionType Is Nothing")
-                Dim LoadAssembly As Boolean = Me.LoadAssembly()
-                If (LoadAssembly = False) Then
+                If Not LoadAssembly() Then
                     Trace.WriteLine("GetSolletixLicensingoptionType() LoadAssembly is Nothing")
                     Return Nothing
                 End If
@@ -380,8 +379,7 @@ Public Class SolletixLicensingHelper
             ' The type is cached per instance. A new instance, such as after Default or Dongle is
             ' replaced, resolves it again.
             If _solletixLicensingType Is Nothing Then
-                Dim LoadAssembly As Boolean = Me.LoadAssembly()
-                If LoadAssembly = False OrElse _solletixLicensingAss Is Nothing Then
+                If Not LoadAssembly() OrElse _solletixLicensingAss Is Nothing Then
                     Trace.WriteLine("GetSolletixLicensingType = LoadAssembly Is Nothing")
                     Return Nothing
                 End If
@@ -585,14 +583,14 @@ Public Class SolletixLicensingHelper
             Dim Loc_GetOptions As MethodInfo = LicTpye.GetMethod("GetOptions")
             If Not Loc_GetOptions Is Nothing Then
                 Trace.WriteLine("GetOptions() - Loc_GetOptions = " + Loc_GetOptions.ToString)
-                Dim d1 As Type = GetType(List(Of ))
-                Trace.WriteLine("GetOptions() - d1 = " + d1.ToString)
-                Dim makeme As Type = d1.MakeGenericType(LicOptionTpye)
-                Trace.WriteLine("GetOptions() - makeme = " + makeme.ToString)
+                Dim listDefinition As Type = GetType(List(Of ))
+                Trace.WriteLine("GetOptions() - listDefinition = " + listDefinition.ToString)
+                Dim listType As Type = listDefinition.MakeGenericType(LicOptionTpye)
+                Trace.WriteLine("GetOptions() - listType = " + listType.ToString)
                 ' The element type exists only in the loaded library, so the List(Of
                 ' LicenseOption) is built by reflection. The library's GetOptions fills this same
                 ' instance.
-                Dim options As IList = TryCast(Activator.CreateInstance(makeme), IList)
+                Dim options As IList = TryCast(Activator.CreateInstance(listType), IList)
                 Trace.WriteLine("GetOptions() - options.count = " & options.Count)
                 ' The library's GetOptions is invoked as a static method with the product, the
                 ' option type and the list to fill.
@@ -655,8 +653,7 @@ Public Class SolletixLicensingHelper
             End If
             ' This is called as a static method. If GetOptionTypeName is not found, Invoke on
             ' Nothing throws and the catch returns Nothing.
-            Dim result As String = DirectCast(LicTpye.GetMethod("GetOptionTypeName").Invoke(Nothing, New Object() {ot}), String)
-            Return result
+            Return DirectCast(LicTpye.GetMethod("GetOptionTypeName").Invoke(Nothing, New Object() {ot}), String)
 
         Catch ex As Exception
             MessageBox.Show(ex.Message, "GetOptionTypeName", MessageBoxButton.OK, MessageBoxImage.Warning)

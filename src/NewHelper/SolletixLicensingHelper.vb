@@ -550,7 +550,7 @@ Namespace NewHelper
   ''' </summary>
   Public Function GetOptionTypeName(ByVal ot As AlveRio.NewHelper.OptionType) As String
 
-    Dim GetOptionsInvokeResult As String
+    Dim GetOptionTypeNameInvokeResult As String
 
     Try
 
@@ -567,14 +567,12 @@ Namespace NewHelper
 
       Dim GetOptionTypeNameMI As MethodInfo
 
-      GetOptionsInvokeResult = Nothing
-
       GetOptionTypeNameMI = solletixLicensingTypetoUse.GetMethod("GetOptionTypeName")
       ' DirectCast requires the invoked method to return a String or Nothing.
-      GetOptionsInvokeResult = DirectCast(GetOptionTypeNameMI.Invoke(Nothing, New Object() {ot}), String)
+      GetOptionTypeNameInvokeResult = DirectCast(GetOptionTypeNameMI.Invoke(Nothing, New Object() {ot}), String)
 
 
-      Return GetOptionsInvokeResult
+      Return GetOptionTypeNameInvokeResult
 
     Catch ex As Exception
 
